@@ -51,7 +51,8 @@ Public Class frmMain
             Next
 
         Catch ex As Exception
-            ' An exception skips the remaining DLLs and leaves result unchanged.
+            ' An exception skips the remaining DLLs and fails the run.
+            result = False
             Log.e("RepairDLL", "Start", ex.ToString())
             Console.WriteLine(-1)
         Finally

@@ -32,7 +32,7 @@ Public Class RegistrationTests
         Dim psi As New ProcessStartInfo("/usr/bin/mono", String.Format("""{0}"" ""{1}""", Path.Combine(Dir, "TalleTro.exe"), logPath))
         psi.UseShellExecute = False
         psi.WorkingDirectory = Dir
-        psi.EnvironmentVariables("PATH") = If(withRegsvr32, Stubs & ":", "") & Environment.GetEnvironmentVariable("PATH")
+        psi.EnvironmentVariables("PATH") = If(withRegsvr32, Stubs & ":" & Environment.GetEnvironmentVariable("PATH"), "")
         psi.EnvironmentVariables("REGSVR32_REGISTRY") = Path.Combine(Dir, "registry")
         Using p As Process = Process.Start(psi)
             Assert.True(p.WaitForExit(60000))
@@ -64,5 +64,13 @@ Public Class RegistrationTests
         Dim r = Run(Dlls, logExists:=False)
         Assert.Equal(1, r.Code)
         Assert.Null(r.Log)
+    End Sub
+
+    <Fact>
+    Public Sub AFailedStartOfRegsvr32FailsTheRun()
+        Dim r = Run(Dlls, withRegsvr32:=False)
+        Assert.Equal(0, r.Code)
+        Assert.Contains(" : ERRO : RepairDLL::Start: System.ComponentModel.Win32Exception", r.Log)
+        Assert.EndsWith("Register result: 0 ->False" & Environment.NewLine, r.Log)
     End Sub
 End Class
