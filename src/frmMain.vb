@@ -88,8 +88,7 @@ Public Class Log
         Try
             If LogFile <> "" Then
                 sw = New StreamWriter(LogFile, True)
-                Dim NowTime As Date = Date.Now
-                Dim NowTimeStr As String = NowTime.ToString("yyyy/MM/dd HH:mm:ss")
+                Dim NowTimeStr As String = Date.Now.ToString("yyyy/MM/dd HH:mm:ss")
                 With sw
                     ' Both arguments empty writes a blank separator line.
                     If type = "" AndAlso content = "" Then
